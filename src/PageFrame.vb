@@ -96,6 +96,22 @@ Public Class PageFrame
   Private _ColorMatrix As Imaging.ColorMatrix
   Private _useResources As Boolean
 
+  ''' <summary>
+  ''' Frame sizes in mm: header 30, footer 20, logo cell 40 wide.
+  ''' </summary>
+  Public Sub New()
+    _Visible = True
+    _Logo_Width = 40
+    _Header_Height = 30
+    _Footer_Height = 20
+    _Pos_Width = 40
+    _Date_Width = 30
+    _fString = New FString
+    _ColorMatrix = New Imaging.ColorMatrix
+    _useResources = True
+    _addInfo = ""
+  End Sub
+
   Public ReadOnly Property ClientBound() As RectangleF
     Get
       Return _ClientBounds
