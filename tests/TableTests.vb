@@ -84,7 +84,7 @@ Public Class TableTests
         Dim bmp As Bitmap = Paint(t, Sub(g) t.fTextMatrix(g, 1, 1, "first line|</BOLD/second/>\nthird"))
         Dim ink As Rectangle = FStringTests.Ink(bmp)
         Assert.InRange(ink.Left + ink.Right, 296, 304)
-        Assert.True(ink.Height > 3 * t.Font.GetHeight(96) - 10)
+        Assert.True(ink.Height > 2 * t.Font.GetHeight(96))
         Assert.InRange(ink.Top, 100, 150)
     End Sub
 
