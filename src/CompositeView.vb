@@ -64,9 +64,11 @@ Public Class CompositeView
         ' well.
         RootNode.NodeDataElement = Composite
 
-        For i As Integer = 0 To Composite.List.Count - 1
-            Me.AddDataTreeNode(RootNode, Composite.List(i))
-        Next
+        If Composite.List IsNot Nothing Then
+            For i As Integer = 0 To Composite.List.Count - 1
+                Me.AddDataTreeNode(RootNode, Composite.List(i))
+            Next
+        End If
         ObjectTreeView.ExpandAll()
         ObjectTreeView.EndUpdate()
 

@@ -41,6 +41,10 @@ Public Class CompositeViewTests
 
             Assert.Equal(DockStyle.Fill, tree.Dock)
             Assert.Equal("Composite View", view.Text)
+
+            view.Display(New Part("lone", Nothing))
+            Assert.Equal("lone", tree.Nodes.Cast(Of TreeNode).Single.Text)
+            Assert.Empty(tree.Nodes(0).Nodes)
         Finally
             view.Close()
         End Try
