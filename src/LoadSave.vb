@@ -119,9 +119,11 @@ Public Class LoadSave
 
   Public Function Load(ByVal FileName As String) As Boolean
     If SecurityQuestion() Then
+      Dim OldFileName As String = _FileName
       Try
-        ' The name is stored before LoadFile runs and stays set even if loading fails. Only
-        ' FileNotFoundException is handled here; other exceptions reach the caller.
+        ' The name is stored before LoadFile runs, which reads it, and is put back if loading
+        ' fails, so a later Save does not write over that file. Only FileNotFoundException is
+        ' handled here; other exceptions reach the caller.
         _FileName = FileName
         _LoadSaveObj.LoadFile()
         If Not _RecentFileList Is Nothing Then
@@ -129,9 +131,13 @@ Public Class LoadSave
         End If
         Return True
       Catch ex As FileNotFoundException
+        _FileName = OldFileName
         MessageBox.Show(ex.Message, Application.ProductName, _
                         MessageBoxButtons.OK, MessageBoxIcon.Error)
         Return False
+      Catch
+        _FileName = OldFileName
+        Throw
       End Try
     Else
       Return False
@@ -144,6 +150,7 @@ Public Class LoadSave
       dlg.Filter = _Filter
       If dlg.ShowDialog() = DialogResult.OK Then
 
+        Dim OldFileName As String = _FileName
         Try
           _FileName = dlg.FileName
           _LoadSaveObj.LoadFile()
@@ -152,9 +159,13 @@ Public Class LoadSave
           End If
           Return True
         Catch ex As FileNotFoundException
+          _FileName = OldFileName
           MessageBox.Show(ex.Message, Application.ProductName, _
                           MessageBoxButtons.OK, MessageBoxIcon.Error)
           Return False
+        Catch
+          _FileName = OldFileName
+          Throw
         End Try
       Else
         Return False

@@ -45,13 +45,14 @@ Public Class LoadSaveTests
     End Sub
 
     <Fact>
-    Public Sub FailedLoadKeepsTheNameButNotTheRecentEntry()
+    Public Sub FailedLoadKeepsTheOldNameAndNoRecentEntry()
         Dim doc As New Document With {.LoadError = New IO.IOException("locked")}
         Dim fileMenu As New ToolStripMenuItem("File")
         Dim ls As LoadSave = NewLoadSave(doc, fileMenu)
+        ls.FileName = "good.txt"
 
         Assert.Throws(Of IO.IOException)(Function() ls.Load("bad.txt"))
-        Assert.Equal("bad.txt", ls.FileName)
+        Assert.Equal("good.txt", ls.FileName)
         Assert.False(fileMenu.DropDownItems(2).Available)
         Assert.Equal("All Files (*.*)|*.*", ls.Filter)
     End Sub
