@@ -49,6 +49,9 @@ Public Class Setting
         Else
             m_UserName = UserName
         End If
+        ' The user element's name must be a valid XML name, so a space or a leading digit is
+        ' escaped (John Smith becomes John_x0020_Smith); valid names stay as they are.
+        m_UserName = XmlConvert.EncodeLocalName(m_UserName)
 
         ' No external DTDs or entities are resolved during loading.
         m_XMLDoc.XmlResolver = Nothing
@@ -98,6 +101,8 @@ Public Class Setting
             x.SetAttribute("Value", Value)
         Else
             attr = XmlNodeKey.Attributes("Value")
+            ' A key element made as a section has no Value yet.
+            If attr Is Nothing Then attr = XmlNodeKey.Attributes.Append(m_XMLDoc.CreateAttribute("Value"))
             ' Set the value.
             attr.Value = Value
         End If

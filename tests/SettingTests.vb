@@ -33,16 +33,16 @@ Public Class SettingTests
     <Fact>
     Public Sub EachUserHasOwnValues_AndMultiValuedKeysAreNotSingleValues()
         Dim file As String = NewFile("app.cfg")
-        Setting.Load(file, "Anna")
+        Setting.Load(file, "Anna Maria")
         Setting.SetValue("S", "One", "1")
         Setting.SetValue("S", "Many", "k", "v")
         Assert.Equal("default", Setting.GetValue("S", "Many", "default"))
         Assert.Equal("default", Setting.GetValue("S", "Many", "other", "default"))
         Setting.Save()
 
-        Setting.Load(file, "Ben")
+        Setting.Load(file, "2Ben")
         Assert.Equal("default", Setting.GetValue("S", "One", "default"))
-        Setting.Load(file, "Anna")
+        Setting.Load(file, "Anna Maria")
         Assert.Equal("1", Setting.GetValue("S", "One", "default"))
     End Sub
 
