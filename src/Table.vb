@@ -19,6 +19,8 @@ Public Class Table
     Private _AlignText As eAlignText = eAlignText.LeftToRight
     Private _StringFormat As StringFormat = New StringFormat
     Private _HeadColCombineList As ArrayList = New ArrayList
+    ' True once Draw has taken the merged-title band off row 0; setting Rows (and so Init) clears it.
+    Private _HeadColCombineTaken As Boolean = False
     ' Table option
     Private _OptimizedForFax As Boolean = False
     Private _ColorBlackWhite As Boolean = False
@@ -79,9 +81,9 @@ Public Class Table
             Me._RowHeight.Clear()
             ' At least one line
             Me._Rows = Math.Max(Value, 1)
-            ' Capacity takes the unclamped value, and the height indexer checks against Capacity
-            ' rather than Count.
+            ' Capacity takes the unclamped value and bounds the heights the indexer can write.
             _RowHeight.Capacity = Value
+            Me._HeadColCombineTaken = False
         End Set
     End Property
     Public Property Cols() As Integer
@@ -91,8 +93,13 @@ Public Class Table
         Set(ByVal Value As Integer)
             ' At least one line
             Me._Cols = Math.Max(Value, 1)
-            ' Unlike Rows, this setter keeps the existing column widths; Init clears them.
-            _ColWidth.Capacity = Value
+            ' Unlike Rows, this setter keeps the existing column widths: those beyond the new count
+            ' are dropped and new columns get width 0. Init clears them first and adds its own.
+            If _ColWidth.Count > Me._Cols Then _ColWidth.RemoveRange(Me._Cols, _ColWidth.Count - Me._Cols)
+            _ColWidth.Capacity = Me._Cols
+            While _ColWidth.Count > 0 And _ColWidth.Count < Me._Cols
+                _ColWidth.Add(0.0F)
+            End While
         End Set
     End Property
     Public Property FixedRows() As Integer
@@ -144,11 +151,12 @@ Public Class Table
         End Set
     End Property
     ''' <summary>
-    ''' Indexes at or beyond the list capacity read as 0 and are ignored on write.
+    ''' Heights not yet filled read as 0. Indexes at or beyond the list capacity are ignored on
+    ''' write; below it, a write fills the rows before it with 0.
     ''' </summary>
     Default Public Property RowHeight(ByVal Index As Integer) As Single
         Get
-            If Index < _RowHeight.Capacity Then
+            If Index < _RowHeight.Count Then
                 Return CSng(_RowHeight(Index))
             Else
                 Return 0
@@ -157,10 +165,13 @@ Public Class Table
         Set(ByVal Value As Single)
             ' Each write re-sums every row so Height always equals the sum of the row heights.
             If Index < _RowHeight.Capacity Then
+                While _RowHeight.Count <= Index
+                    _RowHeight.Add(0.0F)
+                End While
                 _RowHeight(Index) = Value
                 ' This insure to recalculate height when modification
                 Me._Height = 0
-                For r As Integer = 0 To _RowHeight.Capacity - 1
+                For r As Integer = 0 To _RowHeight.Count - 1
                     Me._Height += CSng(_RowHeight(r))
                 Next
             End If
@@ -168,7 +179,7 @@ Public Class Table
     End Property
     Public Property ColWidth(ByVal Index As Integer) As Single
         Get
-            If Index < _ColWidth.Capacity Then
+            If Index < _ColWidth.Count Then
                 Return CSng(_ColWidth(Index))
             Else
                 Return 0
@@ -177,10 +188,13 @@ Public Class Table
         Set(ByVal Value As Single)
             ' Each write re-sums every column so Width always equals the sum of the column widths.
             If Index < _ColWidth.Capacity Then
+                While _ColWidth.Count <= Index
+                    _ColWidth.Add(0.0F)
+                End While
                 _ColWidth(Index) = Value
                 ' This insure to recalculate width when modification
                 Me._Width = 0
-                For r As Integer = 0 To _ColWidth.Capacity - 1
+                For r As Integer = 0 To _ColWidth.Count - 1
                     Me._Width += CSng(_ColWidth(r))
                 Next
             End If
@@ -301,9 +315,12 @@ Public Class Table
         t = Me._Top
 
         If Me._HeadColCombineList.Count > 0 Then
-            ' Row 0 gives up the band height so the band and the grid together still span the
-            ' table height.
-            Me._RowHeight(0) = CSng(Me._RowHeight(0)) - Me._HeadColCombineHeight
+            ' Row 0 gives up the band height, once, so the band and the grid together still span
+            ' the table height.
+            If Not Me._HeadColCombineTaken Then
+                Me._RowHeight(0) = CSng(Me._RowHeight(0)) - Me._HeadColCombineHeight
+                Me._HeadColCombineTaken = True
+            End If
             For i = 0 To Me._HeadColCombineList.Count - 1
                 ColumnTitle = DirectCast(Me._HeadColCombineList(i), TableHeaderColCombine)
 
@@ -317,10 +334,14 @@ Public Class Table
                 For c = ColumnTitle.StartCol To ColumnTitle.EndCol
                     Width += CSng(Me._ColWidth(c))
                 Next
-                g.FillRectangle(New Drawing.SolidBrush(ColorHeadColCombine), l, t, Width, Me._HeadColCombineHeight)
+                Using b As New Drawing.SolidBrush(ColorHeadColCombine)
+                    g.FillRectangle(b, l, t, Width, Me._HeadColCombineHeight)
+                End Using
                 g.DrawRectangle(p, l, t, Width, Me._HeadColCombineHeight)
                 ' The text box is one line width taller than the band rectangle.
-                g.DrawString(ColumnTitle.Text, New Font(Me._Font.Name, Me._Font.Size, FontStyle.Bold), Brushes.Black, New RectangleF(l, t, Width, Me._HeadColCombineHeight + Me._LineWidth), Me._StringFormat)
+                Using f As New Font(Me._Font.Name, Me._Font.Size, FontStyle.Bold)
+                    g.DrawString(ColumnTitle.Text, f, Brushes.Black, New RectangleF(l, t, Width, Me._HeadColCombineHeight + Me._LineWidth), Me._StringFormat)
+                End Using
             Next
 
             ' All grid rows start below the merged-title band.
@@ -340,12 +361,14 @@ Public Class Table
                 ' A cell is shaded when it is in a fixed column or a fixed row. It is filled
                 ' before the outline so the border stays on top.
                 If c < Me._FixedCols Or r < Me._FixedRows Then
-                    g.FillRectangle(New Drawing.SolidBrush(ColorFixed), l, t, CSng(Me._ColWidth(c)), CSng(Me._RowHeight(r)))
+                    Using b As New Drawing.SolidBrush(ColorFixed)
+                        g.FillRectangle(b, l, t, CSng(Me._ColWidth(c)), CSng(Me._RowHeight(r)))
+                    End Using
                 End If
                 g.DrawRectangle(p, l, t, CSng(Me._ColWidth(c)), CSng(Me._RowHeight(r)))
             Next
         Next
-
+        p.Dispose()
 
     End Sub
     Public Sub TextMatrix(ByRef g As Graphics, ByVal Row As Integer, ByVal Col As Integer, ByVal Text As String)
@@ -488,6 +511,7 @@ Public Class Table
 
         p = New Pen(tmpColor, 2 * Me._LineWidth)
         g.DrawRectangle(p, Me._Left + 2 * Me._LineWidth, t + 2 * Me._LineWidth, Me._Width - 4 * Me._LineWidth, CSng(Me._RowHeight(Row)) - 4 * Me._LineWidth)
+        p.Dispose()
     End Sub
     ''' <summary>
     ''' Any entry here pushes every row and all cell text down by HeadColCombineHeight.

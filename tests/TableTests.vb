@@ -50,6 +50,27 @@ Public Class TableTests
         Assert.Equal(30.0F, t(0))
         Assert.Equal(0, Dark(bmp, New Rectangle(2, 2, 96, 16)))
         Assert.True(Dark(bmp, New Rectangle(2, 22, 96, 26)) > 0)
+        Paint(t, AddressOf t.Draw)
+        Assert.Equal(30.0F, t(0))
+    End Sub
+
+    <Fact>
+    Public Sub RowsAndColsSetAfterInit()
+        Dim t As New Table
+        t.Init(0, 0, 300, 200, 5, 4)
+        t.Cols = 3
+        Assert.Equal({60.0F, 60.0F, 60.0F}, {t.ColWidth(0), t.ColWidth(1), t.ColWidth(2)})
+        Assert.Equal(0.0F, t.ColWidth(3))
+        t.Cols = 4
+        t.ColWidth(3) = 20
+        Assert.Equal(200.0F, t.Width)
+        t.Rows = 2
+        Assert.Equal(0.0F, t(1))
+        t(1) = 80
+        t(0) = 40
+        Assert.Equal(120.0F, t.Height)
+        Dim bmp As Bitmap = Paint(t, AddressOf t.Draw)
+        Assert.Equal(Color.Black.ToArgb, bmp.GetPixel(200, 60).ToArgb)
     End Sub
 
     <Theory>
