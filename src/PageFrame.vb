@@ -198,9 +198,8 @@ Public Class PageFrame
   ''' </remarks>
   Public ReadOnly Property RowOfPage() As Integer
     Get
-      ' This equals _Row Mod _RowsPage. With 50 rows per page, row 51 gives 1 and row 100 gives
-      ' 0.
-      Return _Row - (_Row \ _RowsPage) * _RowsPage
+      ' With 50 rows per page, row 51 gives 1 and row 100 gives 50.
+      Return _Row - ((_Row - 1) \ _RowsPage) * _RowsPage
     End Get
   End Property
 
@@ -375,6 +374,7 @@ Public Class PageFrame
     g.PageUnit = GraphicsUnit.Millimeter
     g.PageScale = 1
     _HeightRow = g.MeasureString("ABC", _Font).Height
+    g.Dispose()
     ' Only whole rows count: 194 / 4.2 = 46.2 gives 46 rows per page.
     _RowsPage = Int(_ClientBounds.Height / _HeightRow)
 
@@ -466,7 +466,9 @@ Public Class PageFrame
       ' The line runs through the vertical middle of the row: with a row height of 4 it sits 2
       ' below the row top.
       y = _ClientBounds.Top + (Row - _StartRow) * _HeightRow + 0.5F * _HeightRow
-      g.DrawLine(New Pen(Color.Black, 0.25), _ClientBounds.Left + x, y, _ClientBounds.Left + x + length, y)
+      Using p As New Pen(Color.Black, 0.25)
+        g.DrawLine(p, _ClientBounds.Left + x, y, _ClientBounds.Left + x + length, y)
+      End Using
       ' Here _Current.X is relative to the client left edge, while the text overloads store an
       ' absolute X.
       _Current.X = x + length
@@ -544,7 +546,9 @@ Public Class PageFrame
 
   Public Sub OutTextRowf(ByVal g As Graphics, ByVal Text As String, ByVal CrLf As Boolean, ByVal FontColor As Color)
     If IsPage() Then
-      _fString.Draw(Text, g, _Font, Brushes.Red, _ClientBounds.Left, _ClientBounds.Top + (_Row - _StartRow) * _HeightRow)
+      Using b As New SolidBrush(FontColor)
+        _fString.Draw(Text, g, _Font, b, _ClientBounds.Left, _ClientBounds.Top + (_Row - _StartRow) * _HeightRow)
+      End Using
       _Current.X = _ClientBounds.Left + _fString.TextWidth
     End If
     If CrLf Then
@@ -787,16 +791,19 @@ Public Class PageFrame
       g.RotateTransform(-90)
       g.DrawString(_TextDALNONO_LANLADEX & _Copyright, f, Brushes.Black, 0, 0)
       g.Restore(gs)
+      f.Dispose()
+      framePen.Dispose()
+      ia.Dispose()
 
 
     End If
   End Sub
 
   Public Sub SetRowAtCurrentY(ByVal Y As Double)
-    ' Keeps the page base and adds the rows below Top. With 50 rows per page, row 60, Top 20,
-    ' row height 4 and Y 41: 50 + Int(21 / 4) + 1 = 56. A Y above Top gives the first row of
-    ' that base.
-    _Row = (Int(_Row / _RowsPage) * _RowsPage) + Int(Math.Max(0, Y - _ClientBounds.Top) / _HeightRow) + 1
+    ' Keeps the page base and adds the rows below Top. With 50 rows per page, row 60 (or 100),
+    ' Top 20, row height 4 and Y 41: 50 + Int(21 / 4) + 1 = 56. A Y above Top gives the first
+    ' row of that base.
+    _Row = (Int((_Row - 1) / _RowsPage) * _RowsPage) + Int(Math.Max(0, Y - _ClientBounds.Top) / _HeightRow) + 1
 
   End Sub
 
