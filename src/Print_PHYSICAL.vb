@@ -112,13 +112,15 @@ Public Class Print_PHYSICAL
             ' The device context must be released before the Graphics object is used again.
             g.ReleaseHdc(hdc)
             g.PageUnit = GraphicsUnit.Millimeter
+            g.Dispose()
             If Not PrintDoc.DefaultPageSettings.Landscape Then
                 ' The doubles are rounded into an integer Rectangle, so bounds are whole
-                ' millimetres. An offset larger than the margin clamps X or Y to 0.
+                ' millimetres. An offset larger than the margin clamps X or Y to 0. X and Y start at
+                ' the printable area, so the offset also comes off the paper size.
                 m_MarginBounds.X = Math.Max(Left - m_OffSet_X, 0)
                 m_MarginBounds.Y = Math.Max(Top - m_OffSet_Y, 0)
-                m_MarginBounds.Width = Math.Min(m_PrintWidth_PHYSICAL - m_MarginBounds.X - Right, m_PrintWidth)
-                m_MarginBounds.Height = Math.Min(m_PrintHeight_PHYSICAL - m_MarginBounds.Y - Bottom, m_PrintHeight)
+                m_MarginBounds.Width = Math.Min(m_PrintWidth_PHYSICAL - m_OffSet_X - m_MarginBounds.X - Right, m_PrintWidth)
+                m_MarginBounds.Height = Math.Min(m_PrintHeight_PHYSICAL - m_OffSet_Y - m_MarginBounds.Y - Bottom, m_PrintHeight)
             Else
                 ' In landscape the paper is turned, so the top and right margins feed X and Y, and
                 ' the physical height becomes the width.
@@ -127,10 +129,10 @@ Public Class Print_PHYSICAL
                 m_MarginBounds.Width = Math.Min(m_PrintHeight_PHYSICAL - m_MarginBounds.X - Bottom, m_PrintHeight)
                 m_MarginBounds.Height = Math.Min(m_PrintWidth_PHYSICAL - m_MarginBounds.Y - Left, m_PrintWidth)
             End If
+            m_InvalidPrinterException = False
 
         Catch ex As Exception
-            ' Once set, this flag stays True because this class never clears it. The bounds keep
-            ' their previous values.
+            ' A later successful call clears the flag. The bounds keep their previous values.
             m_InvalidPrinterException = True
             m_ExceptionMessage = ex.Message
         End Try
