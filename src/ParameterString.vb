@@ -1,7 +1,6 @@
 Imports System.Text.RegularExpressions
 
 Public Class ParameterString
-    Private Shared UniquePatternList As New Generic.List(Of String)
     ''' <summary>
     ''' Matches placeholders with a one- or two-digit index, an optional alignment and an optional
     ''' format. A three-digit index does not match.
@@ -21,7 +20,8 @@ Public Class ParameterString
         Dim maxIndex As Integer, nbParameters As Integer
 
         maxIndex = -1
-        UniquePatternList.Clear()
+        ' Each call keeps its own list, so concurrent calls do not share it.
+        Dim UniquePatternList As New Generic.List(Of String)
 
         For i As Integer = 0 To m.Count - 1
             If Not UniquePatternList.Contains(m.Item(i).Value) Then

@@ -90,7 +90,12 @@ Public Class RTFText
             tmpText = tmpText.Substring(nIdx + 2)
             nIdx1 = tmpText.IndexOf("/"c)
 
-            nIdx2 = tmpText.Substring(nIdx1).IndexOf("/>") + nIdx1
+            nIdx2 = tmpText.IndexOf("/>", nIdx1 + 1)
+            ' A tag without its "/" or its closing "/>" is written as plain text.
+            If nIdx1 = -1 Or nIdx2 = -1 Then
+                tmpText = "</" & tmpText
+                Exit While
+            End If
             ' Tag names are case-insensitive. An unknown tag writes its text unformatted.
             cSteuer = tmpText.Substring(0, nIdx1).ToUpper
             cText = tmpText.Substring(nIdx1 + 1, nIdx2 - nIdx1 - 1)
