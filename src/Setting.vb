@@ -151,7 +151,7 @@ Public Class Setting
 
         For Each Item As KeyValuePair(Of String, String) In [Values]
             x = m_XMLDoc.CreateElement([Key])
-            x = CType(xn.AppendChild(x), XmlElement)
+            x = xn.AppendChild(x)
             x.SetAttribute("Key", Item.Key)
             x.SetAttribute("Value", Item.Value)
         Next
@@ -191,9 +191,7 @@ Public Class Setting
 
     Public Shared Function GetValue(Of T)(ByVal Section As String, ByVal [Key] As String, ByVal DefaultValue As Object) As T
 
-        Dim obj As Object = GetValue(Section, [Key], DefaultValue)
-
-        Return CType(obj, T)
+        Return CType(GetValue(Section, [Key], DefaultValue), T)
     End Function
 
     Private Shared Function GetValues(ByVal Section As String, ByVal [Key] As String) As Dictionary(Of String, String)
@@ -220,7 +218,7 @@ Public Class Setting
         For i As Integer = 0 To xnL.Count - 1
             ' Elements without a Key attribute are listed under "None". Two elements with the same
             ' Key make Add throw.
-            GetValues.Add(If(xnL(i).Attributes("Key") Is Nothing, "None", xnL(i).Attributes("Key").Value.ToString), xnL(i).Attributes("Value").Value.ToString)
+            GetValues.Add(If(xnL(i).Attributes("Key") Is Nothing, "None", xnL(i).Attributes("Key").Value), xnL(i).Attributes("Value").Value)
         Next
     End Function
 
