@@ -7,7 +7,7 @@ Public Class RTFText
     ''' <summary>
     ''' Carriage return followed by line feed.
     ''' </summary>
-    Public Shared cCrLf As String = Convert.ToChar(13).ToString & Convert.ToChar(10).ToString
+    Public Shared cCrLf As String = vbCrLf
     Public Sub New()
 
     End Sub
@@ -76,7 +76,7 @@ Public Class RTFText
         Loop While tmpText.IndexOf("\t[") <> -1
 
         ' The markers become real tab characters only here, so expanded counts are included.
-        tmpText = tmpText.Replace("\t", Convert.ToChar(9).ToString)
+        tmpText = tmpText.Replace("\t", vbTab)
 
 
         While True

@@ -404,7 +404,7 @@ Public Class Table
 
         ' Only the two-character text backslash-n is treated as a line break, and it becomes CR
         ' LF.
-        Text = Text.Replace("\n", Convert.ToChar(13).ToString & Convert.ToChar(10).ToString)
+        Text = Text.Replace("\n", vbCrLf)
 
         g.TranslateTransform(l, t)
         Select Case Me._AlignText
