@@ -101,11 +101,11 @@ Public Class CompositeView
     Private Sub ObjectTreeView_AfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles ObjectTreeView.AfterSelect
         ' The property is looked up by name because the node's generic type argument is not known
         ' in this handler. A node without it leaves the grid unchanged.
-        Dim Prop() As System.Reflection.PropertyInfo = ObjectTreeView.SelectedNode.GetType().GetProperties()
+        Dim Props() As System.Reflection.PropertyInfo = ObjectTreeView.SelectedNode.GetType().GetProperties()
 
-        For Each tmp As System.Reflection.PropertyInfo In Prop
-            If tmp.Name = "NodeDataElement" Then
-                PropertyGrid1.SelectedObject = tmp.GetValue(ObjectTreeView.SelectedNode, Nothing)
+        For Each Prop As System.Reflection.PropertyInfo In Props
+            If Prop.Name = "NodeDataElement" Then
+                PropertyGrid1.SelectedObject = Prop.GetValue(ObjectTreeView.SelectedNode, Nothing)
                 Exit For
             End If
         Next
