@@ -360,14 +360,14 @@ Public Class PageFrame
     _Printer = Printer
     Dim g As Graphics
 
-    Dim rectf As Rectangle = _Printer.MarginBounds
+    Dim marginBounds As Rectangle = _Printer.MarginBounds
 
     ' The client area is the margin box less the header, the footer and the offsets. A margin
     ' height of 250, header 30 and footer 20 gives 250 - 30 - 20 - 6 = 194.
-    _ClientBounds.X = rectf.Left + _Offset_LeftRight
-    _ClientBounds.Y = rectf.Top + _Header_Height + _Offset_TopBottom
-    _ClientBounds.Width = rectf.Width - 2 * _Offset_LeftRight
-    _ClientBounds.Height = rectf.Height - _Header_Height - _Footer_Height - 2 * _Offset_TopBottom
+    _ClientBounds.X = marginBounds.Left + _Offset_LeftRight
+    _ClientBounds.Y = marginBounds.Top + _Header_Height + _Offset_TopBottom
+    _ClientBounds.Width = marginBounds.Width - 2 * _Offset_LeftRight
+    _ClientBounds.Height = marginBounds.Height - _Header_Height - _Footer_Height - 2 * _Offset_TopBottom
 
     ' Measuring in millimetres keeps _HeightRow in the same unit as _ClientBounds.
     g = _Printer.PrintDocument.PrinterSettings.CreateMeasurementGraphics()
@@ -642,7 +642,7 @@ Public Class PageFrame
       End If
 
       Dim rect As RectangleF
-      Dim rectf As Rectangle = _Printer.MarginBounds
+      Dim marginBounds As Rectangle = _Printer.MarginBounds
 
       Dim bmpHeight, bmpWidth As Single
       Dim factor As Single
@@ -661,7 +661,7 @@ Public Class PageFrame
 
       'Berechnung des Rechtecks zum Zeichnen
       Dim ZielRec As New Rectangle( _
-          rectf.Left + (_Logo_Width - bmpWidth) / 2, rectf.Top + (_Header_Height - bmpHeight) / 2, _
+          marginBounds.Left + (_Logo_Width - bmpWidth) / 2, marginBounds.Top + (_Header_Height - bmpHeight) / 2, _
           bmpWidth, bmpHeight)
 
       'Monochrom oder Farbig
@@ -674,18 +674,18 @@ Public Class PageFrame
       'PrintMargin
       g.DrawRectangle(framePen, _Printer.MarginBounds)
       'PrintFooterFileName
-      g.DrawString(_FileName, f, Brushes.Black, rectf.Left, rectf.Top + rectf.Height)
+      g.DrawString(_FileName, f, Brushes.Black, marginBounds.Left, marginBounds.Top + marginBounds.Height)
 
       'BreiteBlaueVertikale = restliche Breite
-      _BV_Width = (rectf.Width - _Logo_Width - _Pos_Width)
+      _BV_Width = (marginBounds.Width - _Logo_Width - _Pos_Width)
       'Heading Rechteck bis unterer Rand des Kopfes
-      Dim left As PointF = New PointF(rectf.Left, rectf.Top + _Header_Height)
-      Dim right As PointF = New PointF(left.X + rectf.Width, left.Y)
+      Dim left As PointF = New PointF(marginBounds.Left, marginBounds.Top + _Header_Height)
+      Dim right As PointF = New PointF(left.X + marginBounds.Width, left.Y)
       'untere Randlinie
       g.DrawLine(framePen, left, right)
 
       left.X = left.X + _Logo_Width
-      left.Y = rectf.Top
+      left.Y = marginBounds.Top
       right.X = left.X
       'Linie nach dem Logo bis unterer Rand Header
       g.DrawLine(framePen, left, right)
@@ -704,20 +704,20 @@ Public Class PageFrame
       ' right.Y still holds the half-header height, so this divider splits only the upper half
       ' of the Pos block into ProNr and Side.
       left.X = left.X + _Pos_Width / 2
-      left.Y = rectf.Top
+      left.Y = marginBounds.Top
       right.X = left.X
       'Linie nach Pos bis unterer Rand
       g.DrawLine(framePen, left, right)
 
 
-      left.X = rectf.Left
-      left.Y = rectf.Top + rectf.Height - _Footer_Height
-      right.X = left.X + rectf.Width
+      left.X = marginBounds.Left
+      left.Y = marginBounds.Top + marginBounds.Height - _Footer_Height
+      right.X = left.X + marginBounds.Width
       right.Y = left.Y
       'Horizontale Linie oberer Rand Footer
       g.DrawLine(framePen, left, right)
 
-      left.X = left.X + rectf.Width - _Date_Width
+      left.X = left.X + marginBounds.Width - _Date_Width
       right.X = left.X
       right.Y = left.Y + _Footer_Height
       'Vertikale Linie nach Adresse/Datum/Blatt bis unterer Rand Footer
@@ -727,8 +727,8 @@ Public Class PageFrame
       'Font für Heading und Abständebestimmung
       Dim sizef As SizeF = g.MeasureString("ABC", f)
       ' Each text cell is inset 1 mm from its lines, and SetClip keeps its text inside the cell.
-      rect.X = rectf.Left + _Logo_Width + 1
-      rect.Y = rectf.Top + 1
+      rect.X = marginBounds.Left + _Logo_Width + 1
+      rect.Y = marginBounds.Top + 1
       rect.Width = _BV_Width - 2
       rect.Height = _Header_Height - 2
       'Client <-- Außerhalb Headingtext machen
@@ -764,9 +764,9 @@ Public Class PageFrame
       g.DrawString(Pos_Heading, f, Brushes.Black, rect.X, rect.Y)
       g.DrawString(Position, f, Brushes.Black, rect.X, rect.Y + sizef.Height)
 
-      rect.X = rectf.Left + 1
-      rect.Y = rectf.Top + rectf.Height - _Footer_Height + 1
-      rect.Width = rectf.Width - _Date_Width - 2
+      rect.X = marginBounds.Left + 1
+      rect.Y = marginBounds.Top + marginBounds.Height - _Footer_Height + 1
+      rect.Width = marginBounds.Width - _Date_Width - 2
       rect.Height = _Footer_Height - 2
       g.SetClip(rect)
       If Not _Project Is Nothing Then
@@ -774,7 +774,7 @@ Public Class PageFrame
         g.DrawString(_Project.Adr(4), f, Brushes.Black, rect.X, rect.Y + sizef.Height)
       End If
 
-      rect.X = rect.X + rectf.Width - _Date_Width
+      rect.X = rect.X + marginBounds.Width - _Date_Width
       rect.Width = _Date_Width - 2
       g.SetClip(rect)
       g.DrawString(Date_Heading, f, Brushes.Black, rect.X, rect.Y)
@@ -787,7 +787,7 @@ Public Class PageFrame
 
       ' This uses unrotated page coordinates. The text starts one text height left of the margin
       ' at the footer line and, turned by -90 degrees, runs upward.
-      g.TranslateTransform(rectf.Left - g.MeasureString("ABC", f).Height, rectf.Top + rectf.Height - _Footer_Height)
+      g.TranslateTransform(marginBounds.Left - g.MeasureString("ABC", f).Height, marginBounds.Top + marginBounds.Height - _Footer_Height)
       g.RotateTransform(-90)
       g.DrawString(_TextDALNONO_LANLADEX & _Copyright, f, Brushes.Black, 0, 0)
       g.Restore(gs)
